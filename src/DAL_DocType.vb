@@ -1,0 +1,94 @@
+Public Class DAL_DocType
+
+    Private P_CnStr As String
+    Private P_strType As String
+    Private p_Result As Integer
+    Private dataread As SqlClient.SqlDataReader
+    Private intResult As Integer
+    Private StrRet(2) As String
+    Private StrLclRet(2) As String 'string locally
+    Private intRet As Integer 'It should Hold return Value
+    Private DSObj As DataSet 'It holds the dataset passed by the user
+    Private colParam As Collection 'It holds the collection of values
+    Private colparamName As Collection
+    Private cnSQL As New SqlClient.SqlConnection
+    Private Coln() As Collection
+    Private DS As New DataSet
+    Private _ScrXmlSchema As String
+    Private strerrmsg As String
+
+    Private objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+    Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Private objTheDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+
+    Private objclas As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objbr As New BRValidation.ClsBRValidation
+
+
+    ''' <summary>
+    ''' Returns doccode from the first row of the first table of LON_sDocType_HLvl. An empty result
+    ''' set throws an index error, which is rethrown to the caller.
+    ''' </summary>
+    Public Function FuncFetchHlvl(ByVal strunqid As String) As String
+        Try
+            Dim DS As New DataSet
+            DS = objTxn.FuncSPRtnDS(strunqid, "LON_sDocType_HLvl")
+            Return DS.Tables(0).Rows(0)("doccode")
+        Catch objException As Exception
+            Throw
+        End Try
+    End Function
+    ''' <summary>
+    ''' Returns the result array. Slot 0 is "-1" when history rows exist, and slot 1 then holds them
+    ''' as XML. Otherwise slot 0 is "1" for no history.
+    ''' </summary>
+    Public Function FnGetHist(ByVal strunqid As String, ByVal strPKID As String) As String()
+        intResult = -1
+        DSObj = New DataSet
+        Dim cnSQL As New SqlClient.SqlConnection
+        Try
+
+            colParam = New Collection
+            colParam.Add(strPKID)
+            DSObj = objTxn.FuncSPRtnDS(strunqid, "LON_sDocType_H_SEL", colParam)
+            ' Naming the set and the table fixes the XML shape: a DETAIL root with one
+            ' LON_tDocumentType element per history row.
+            DSObj.DataSetName = "DETAIL"
+            DSObj.Tables.Item(0).TableName = "LON_tDocumentType"
+            If DSObj.Tables.Count > 0 Then
+                If DSObj.Tables(0).Rows.Count > 0 Then
+                    p_Result = -1
+                Else
+                    StrLclRet(0) = "1" '/*There is no History for the record
+                End If
+            Else
+                StrLclRet(0) = "1" '/*There is no History for the record
+            End If
+            If p_Result = -1 Then
+                StrLclRet(0) = "-1"
+                StrLclRet(1) = objTheDll.FnDSToXML(DSObj)
+            Else
+                StrLclRet(0) = "1" '/*There is no History for the record
+            End If
+
+            Return StrLclRet
+        Catch objException As Exception
+            Throw
+        Finally
+            ' The XML is already built by this point, so dropping the dataset does not affect the
+            ' returned array.
+            DSObj = Nothing
+        End Try
+    End Function
+
+
+    Public Property ScrXmlSchema() As String
+        Get
+            Return _ScrXmlSchema
+        End Get
+        Set(ByVal Value As String)
+            _ScrXmlSchema = Value
+        End Set
+    End Property
+End Class
