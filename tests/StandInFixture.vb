@@ -14,15 +14,20 @@ Public Class StandInFixture
         objServer = New SqlServerStandIn(New SqlConnectionStringBuilder(strCnStr).DataSource.Split(","c)(1), IO.Path.Combine(AppContext.BaseDirectory, "schema.sql"))
     End Sub
 
-    ''' <summary>Runs strSql with arrValues bound to @v1, @v2, …</summary>
-    Public Sub SubRun(ByVal strSql As String, ByVal ParamArray arrValues() As Object)
+    ''' <summary>Runs strSql with arrValues bound to @v1, @v2, …, and gives back its rows.</summary>
+    Public Function FnQuery(ByVal strSql As String, ByVal ParamArray arrValues() As Object) As DataTable
         Using cn As New SqlConnection(strCnStr), cmd As New SqlCommand(strSql, cn)
             For intValue As Integer = 1 To arrValues.Length
                 cmd.Parameters.AddWithValue("@v" & intValue, arrValues(intValue - 1))
             Next
-            cn.Open()
-            cmd.ExecuteNonQuery()
+            Dim dtRows As New DataTable
+            Call New SqlDataAdapter(cmd).Fill(dtRows)
+            Return dtRows
         End Using
+    End Function
+
+    Public Sub SubRun(ByVal strSql As String, ByVal ParamArray arrValues() As Object)
+        FnQuery(strSql, arrValues)
     End Sub
 
     ''' <summary>Opens a connection for a new unique id, as the business layer does.</summary>
