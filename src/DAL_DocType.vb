@@ -56,6 +56,7 @@ Public Class DAL_DocType
             ' LON_tDocumentType element per history row.
             DSObj.DataSetName = "DETAIL"
             DSObj.Tables.Item(0).TableName = "LON_tDocumentType"
+            p_Result = 0
             If DSObj.Tables.Count > 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
                     p_Result = -1

@@ -118,6 +118,7 @@ Public Class DAL_LON_SQFA
                            bulkcp.DestinationTableName = "Lon_tSQFA"
 
 
+                           p_Result = 0
                            Try
                                bulkcp.WriteToServer(dr)
                                dr.Close()

@@ -118,6 +118,7 @@ Public Class DAL_LonBulkUpload
                         bulkcp.DestinationTableName = "Lon_tBulkUpld"
 
 
+                        p_Result = 0
                         Try
                             bulkcp.WriteToServer(dr)
                             dr.Close()

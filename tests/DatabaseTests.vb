@@ -74,6 +74,18 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ReusedInstanceReportsAKeyWithoutHistory()
+        objDb.SubRun("INSERT INTO LON_tDocumentType_H VALUES (8, 'Deed', 'U1', '2026-01-02'); INSERT INTO LON_tInsHead_H VALUES ('INS-8', 'LN8', 'Inspector B', '2026-02-01', 'U1', '2026-02-02')")
+        Dim strUniqueId As String = objDb.FnConnect()
+        Dim objDocType As New DAL_DocType
+        Assert.Equal("-1", objDocType.FnGetHist(strUniqueId, "8")(0))
+        Assert.Equal("1", objDocType.FnGetHist(strUniqueId, "404")(0))
+        Dim objInsMst As New DAL_InsMst
+        Assert.Equal("-1", objInsMst.FnGetHist(strUniqueId, "INS-8")(0))
+        Assert.Equal("1", objInsMst.FnGetHist(strUniqueId, "404")(0))
+    End Sub
+
+    <Fact>
     Public Sub FailingReportProcedureReachesTheCallerAndClosesTheConnection()
         Dim strUniqueId As String = objDb.FnConnect()
         objDb.SubRun("ALTER TABLE RptW_tReport RENAME TO RptW_tReport_Away")

@@ -56,17 +56,24 @@ Public Class UploadTests
     End Sub
 
     <Fact>
-    Public Sub FailedCopyIsShownAndReturnsZero()
-        Dim strPath As String = FnWorkbook(New NPOI.XSSF.UserModel.XSSFWorkbook(), ".xlsx", {"Branch", "Amount"}, {"BRANCH-NAME-TOO-LONG", 5.0})
+    Public Sub FailedCopyAfterAGoodOneIsShownAndReturnsZero()
+        Dim arrHeader() As Object = {"Consumercode", "Branch", "CustomerName", "Amount"}
+        Dim strGood As String = FnWorkbook(New NPOI.XSSF.UserModel.XSSFWorkbook(), ".xlsx", arrHeader, {"C9", "B09", "N", 1.0})
+        Dim strLong As String = FnWorkbook(New NPOI.XSSF.UserModel.XSSFWorkbook(), ".xlsx", arrHeader, {"C9", "BRANCH-NAME-TOO-LONG", "N", 5.0})
+        Dim objSqfa As New DAL_LON_SQFA
+        Dim objPdc As New DAL_LonBulkUpload
         Dim swError As New IO.StringWriter
         Dim twOld As IO.TextWriter = Console.Error
         Console.SetError(swError)
         Try
-            Assert.Equal("0", New DAL_LON_SQFA().FnInsertData(ScreenXml, strPath, "2", "CYC3", "2026-12-18", "long.xlsx")(0))
+            Assert.Equal("-1", objSqfa.FnInsertData(ScreenXml, strGood, "2", "CYC3", "2026-12-18", "good.xlsx")(0))
+            Assert.Equal("0", objSqfa.FnInsertData(ScreenXml, strLong, "2", "CYC3", "2026-12-18", "long.xlsx")(0))
+            Assert.Equal("-1", objPdc.FnInsertPDCData(ScreenXml, strGood, "2", "CYC3", "2026-12-18", "good.xlsx")(0))
+            Assert.Equal("0", objPdc.FnInsertPDCData(ScreenXml, strLong, "2", "CYC3", "2026-12-18", "long.xlsx")(0))
         Finally
             Console.SetError(twOld)
         End Try
         Assert.Contains("InvalidOperationException", swError.ToString())
-        Assert.Equal(0, objDb.FnQuery("SELECT * FROM Lon_tSQFA WHERE FileName = 'long.xlsx'").Rows.Count)
+        Assert.Equal(0, objDb.FnQuery("SELECT FileName FROM Lon_tSQFA WHERE FileName = 'long.xlsx' UNION ALL SELECT FileName FROM Lon_tBulkUpld WHERE FileName = 'long.xlsx'").Rows.Count)
     End Sub
 End Class
