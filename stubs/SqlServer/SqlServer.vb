@@ -81,7 +81,8 @@ Public Class SqlServerStandIn
                             Case &H10 ' LOGIN7
                                 arrReply = FnLoginAck()
                             Case &H1 ' SQL batch
-                                Dim strSql As String = Encoding.Unicode.GetString(arrMsg, FnSkipHeaders(arrMsg), arrMsg.Length - FnSkipHeaders(arrMsg))
+                                Dim intText As Integer = FnSkipHeaders(arrMsg)
+                                Dim strSql As String = Encoding.Unicode.GetString(arrMsg, intText, arrMsg.Length - intText)
                                 Dim mtBulk As Match = Regex.Match(strSql, "^\s*insert\s+bulk\s+(\S+)", RegexOptions.IgnoreCase)
                                 If mtBulk.Success Then
                                     strBulkTable = FnName(mtBulk.Groups(1).Value)
