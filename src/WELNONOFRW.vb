@@ -43,8 +43,8 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
     Public Class clsXMLMessage
 
         ''' <summary>
-        ''' Fills Coln(0) with the entity values as {name, value}, keyed by name, and DS with the rows, named
-        ''' after the root. A schema, when given, types DS before the rows are read.
+        ''' Fills Coln(0) with the entity values as {name, value}, keyed by name, and DS with the
+        ''' rows, named after the root. A schema, when given, types DS before the rows are read.
         ''' </summary>
         Public Function FuncGetXMLString(ByVal strXml As String, ByRef Coln() As Collection, ByRef DS As DataSet, ByRef strerrmsg As String, ByVal strSchema As String) As Boolean
             Try
