@@ -45,6 +45,7 @@ Public Class DAL_DocType
     ''' </summary>
     Public Function FnGetHist(ByVal strunqid As String, ByVal strPKID As String) As String()
         intResult = -1
+        ReDim StrLclRet(2)
         DSObj = New DataSet
         Dim cnSQL As New SqlClient.SqlConnection
         Try

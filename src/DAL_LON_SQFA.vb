@@ -58,8 +58,8 @@ Public Class DAL_LON_SQFA
        ''' ACE. It returns the StrLclRet field array itself, and only element 0 is written.
        ''' </summary>
        Public Function FnInsertData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+           Dim Oledbcn As New OleDbConnection
            Try
-               Dim Oledbcn As New OleDbConnection
 
                ' An empty path loads nothing and returns "0".
                If filepath <> "" Then
@@ -98,7 +98,7 @@ Public Class DAL_LON_SQFA
                    ' Quotes are doubled so that a quote inside filename, CycleId or valuedt stays
                    ' within its literal. The sheet must be named Sheet1 and have Amount and
                    ' Branch headers. Every row gets Status '0'.
-                   qurystr = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt ,'0' as Status   FROM [Sheet1$]  where [Amount]<>Null OR   [Branch]<>Null "
+                   qurystr = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt ,'0' as Status   FROM [Sheet1$]  where [Amount] Is Not Null OR   [Branch] Is Not Null "
 
                    oledbcmd = New Data.OleDb.OleDbCommand(qurystr, Oledbcn)
                    Using dr As Data.Common.DbDataReader = oledbcmd.ExecuteReader
@@ -149,7 +149,8 @@ Public Class DAL_LON_SQFA
            Catch
                Throw
            Finally
-
+               ' Closed here too, so a failing query does not leave the workbook open.
+               Oledbcn.Close()
            End Try
        End Function
 

@@ -58,8 +58,8 @@ Public Class DAL_LonBulkUpload
     ''' ACE. It returns the StrLclRet field array itself, and only element 0 is written.
     ''' </summary>
     Public Function FnInsertPDCData(ByVal strXml As String, ByVal filepath As String, ByVal flag As String, ByVal CycleId As String, ByVal valuedt As String, ByVal filename As String) As String()
+        Dim Oledbcn As New OleDbConnection
         Try
-            Dim Oledbcn As New OleDbConnection
 
             ' An empty path loads nothing and returns "0".
             If filepath <> "" Then
@@ -98,7 +98,7 @@ Public Class DAL_LonBulkUpload
                 ' Quotes are doubled so that a quote inside filename, CycleId or valuedt stays
                 ' within its literal. The sheet must be named Sheet1 and have Amount,
                 ' Consumercode, Branch and CustomerName headers.
-                qurystr = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt   FROM [Sheet1$]  where [Amount]<>Null OR  [Consumercode]<>Null OR [Branch]<>Null OR [CustomerName]<>Null "
+                qurystr = "SELECT *,'" & Replace(filename, "'", "''") & "' As FileName ,'" & Replace(CycleId, "'", "''") & "' as CycleId,'" & Replace(valuedt, "'", "''") & "' as ValueDt   FROM [Sheet1$]  where [Amount] Is Not Null OR  [Consumercode] Is Not Null OR [Branch] Is Not Null OR [CustomerName] Is Not Null "
                 oledbcmd = New Data.OleDb.OleDbCommand(qurystr, Oledbcn)
                 Using dr As Data.Common.DbDataReader = oledbcmd.ExecuteReader
 
@@ -148,7 +148,8 @@ Public Class DAL_LonBulkUpload
         Catch
             Throw
         Finally
-
+            ' Closed here too, so a failing query does not leave the workbook open.
+            Oledbcn.Close()
         End Try
     End Function
 #End Region

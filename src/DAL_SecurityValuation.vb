@@ -51,10 +51,11 @@ Public Class DAL_SecurityValuation
     End Function
     ''' <summary>
     ''' Loads the history of one security detail key. When rows are found, slot 0 is "-1" and slot 1
-    ''' holds the rows as XML.
+    ''' holds the rows as XML; otherwise slot 0 is "1".
     ''' </summary>
     Public Function FnGetHist(ByVal strpkid As String) As String()
         intResult = -1
+        ReDim StrLclRet(2)
         DSObj = New DataSet
         Dim cn As New SqlClient.SqlConnection
         Try
@@ -82,6 +83,9 @@ Public Class DAL_SecurityValuation
             End If
             If p_Result <> -1 Then
                 intResult = 0
+                StrLclRet(0) = "1"
+                ds = New DataSet
+                ds.Tables.Add("MsgTable").Rows.Add()
                 ds.Tables("MsgTable").Columns.Add("BR_Exceptions", System.Type.GetType("System.String"))
                 ds.Tables("MsgTable").Rows(0).Item("BR_Exceptions") = "1002"
             Else
@@ -92,7 +96,9 @@ Public Class DAL_SecurityValuation
         Catch ex As Exception
             Throw
         Finally
-            ' Clears the field after every call. The returned array does not depend on DSObj.
+            ' Closes the connection opened above and clears the field after every call. The
+            ' returned array does not depend on DSObj.
+            cn.Close()
             DSObj = Nothing
         End Try
     End Function

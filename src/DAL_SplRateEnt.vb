@@ -53,6 +53,7 @@ Public Class DAL_SplRateEnt
     ''' </summary>
     Public Function FnGetHist(ByVal strunqid As String, ByVal pkid As String) As String()
         intResult = -1
+        ReDim StrLclRet(2)
         DSObj = New DataSet
         Dim cn As New SqlClient.SqlConnection
         Try

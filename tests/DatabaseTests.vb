@@ -52,9 +52,11 @@ Public Class DatabaseTests
     <Fact>
     Public Sub SecurityValuationHistoryOnItsOwnConnection()
         objDb.SubRun("INSERT INTO LON_tSecDetl_H VALUES (@v1, 'House', 2500000, '2026-04-01', 'U1', '2026-04-02')", "SEC-1")
-        Dim arrRet() As String = New DAL_SecurityValuation().FnGetHist("SEC-1")
+        Dim objSecVal As New DAL_SecurityValuation
+        Dim arrRet() As String = objSecVal.FnGetHist("SEC-1")
         Assert.Equal("-1", arrRet(0))
         Assert.Equal("House", FnRows(arrRet(1), "LON_tSecDetl").Item(0)("SecDesc").InnerText)
+        Assert.Equal("1", objSecVal.FnGetHist("SEC-404")(0))
     End Sub
 
     <Fact>

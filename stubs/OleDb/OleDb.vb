@@ -1,9 +1,10 @@
 ' Stand-in for System.Data.OleDb and the Jet/ACE Excel providers, which run on Windows only.
 ' It opens the workbook named by Data Source with ExcelDataReader (.xls or .xlsx, whichever
 ' provider the connection string names) and answers the one query shape the uploads build:
-'   SELECT *, 'v' As Name, … FROM [Sheet1$] where [Col]<>Null OR [Col]<>Null …
+'   SELECT *, 'v' As Name, … FROM [Sheet1$] where [Col] Is Not Null OR [Col] Is Not Null …
 ' The sheet's first row is the header, the literal columns are added to every row, and a row is
-' kept when any column named in the where clause has a value.
+' kept when any column named with Is Not Null has a value. As in Jet SQL, [Col]<>Null is Null
+' whatever the cell holds, so it keeps no row.
 Imports System.Data.Common
 Imports System.Text.RegularExpressions
 Imports ExcelDataReader
@@ -42,7 +43,7 @@ Namespace System.Data.OleDb
 
         Public Function ExecuteReader() As DbDataReader
             Dim mtSheet As Match = Regex.Match(strSql, "^\s*SELECT\s+\*(.*)\sFROM\s+\[([^\]]+)\$\]\s*(?:where\s+(.*))?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            If Not mtSheet.Success Then Throw New NotSupportedException("The OLE DB stand-in answers only SELECT *, 'v' As Name, … FROM [Sheet$] where [Col]<>Null OR …: " & strSql)
+            If Not mtSheet.Success Then Throw New NotSupportedException("The OLE DB stand-in answers only SELECT *, 'v' As Name, … FROM [Sheet$] where [Col] Is Not Null OR …: " & strSql)
             If objConn.strDataSource Is Nothing Then Throw New InvalidOperationException("The connection is not open.")
             Dim dtSheet As New DataTable(mtSheet.Groups(2).Value)
             Text.Encoding.RegisterProvider(Text.CodePagesEncodingProvider.Instance)
@@ -59,7 +60,7 @@ Namespace System.Data.OleDb
                 For Each mtLiteral As Match In Regex.Matches(mtSheet.Groups(1).Value, "'((?:[^']|'')*)'\s+As\s+(\w+)", RegexOptions.IgnoreCase)
                     dtSheet.Columns.Add(mtLiteral.Groups(2).Value, GetType(String)).DefaultValue = mtLiteral.Groups(1).Value.Replace("''", "'")
                 Next
-                Dim arrWhere = Regex.Matches(mtSheet.Groups(3).Value, "\[([^\]]+)\]\s*<>\s*Null", RegexOptions.IgnoreCase).Select(Function(m) m.Groups(1).Value).ToArray()
+                Dim arrWhere = Regex.Matches(mtSheet.Groups(3).Value, "\[([^\]]+)\]\s*Is\s+Not\s+Null", RegexOptions.IgnoreCase).Select(Function(m) m.Groups(1).Value).ToArray()
                 While rdBook.Read()
                     Dim drRow As DataRow = dtSheet.NewRow()
                     For intCol As Integer = 0 To Math.Min(rdBook.FieldCount, intSheetCols) - 1

@@ -37,8 +37,8 @@ Public Class DAL_ViewReport
         Try
             With objTxn
                 DSObj = .FuncSPRtnDS(strUniqueId, "RptW_sReportAllDetails")
-                ' When no table comes back, p_Result keeps its value from the last call on this
-                ' instance, which is 0 on the first call.
+                ' No table counts as no rows.
+                p_Result = 0
                 If (DSObj.Tables.Count > 0) Then
                     If (DSObj.Tables(0).Rows.Count > 0) Then
                         p_Result = -1
