@@ -32,8 +32,7 @@ Public Class DAL_DocType
     ''' </summary>
     Public Function FuncFetchHlvl(ByVal strunqid As String) As String
         Try
-            Dim DS As New DataSet
-            DS = objTxn.FuncSPRtnDS(strunqid, "LON_sDocType_HLvl")
+            Dim DS As DataSet = objTxn.FuncSPRtnDS(strunqid, "LON_sDocType_HLvl")
             Return DS.Tables(0).Rows(0)("doccode")
         Catch objException As Exception
             Throw
@@ -47,7 +46,6 @@ Public Class DAL_DocType
         intResult = -1
         ReDim StrLclRet(2)
         DSObj = New DataSet
-        Dim cnSQL As New SqlClient.SqlConnection
         Try
 
             colParam = New Collection

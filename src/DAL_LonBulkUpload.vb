@@ -63,11 +63,8 @@ Public Class DAL_LonBulkUpload
 
             ' An empty path loads nothing and returns "0".
             If filepath <> "" Then
-                Dim objTheDatasetClass As New Collection
-                Dim objTheDtSetClass As New Collection
                 Dim qurystr As String
                 Dim oledbcmd As OleDbCommand
-                Dim dsExcel As New DataSet
 
                 ' Coln must be filled here before FnRtnEntColValue reads the user id, menu id
                 ' and time from it.

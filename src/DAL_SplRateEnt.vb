@@ -38,7 +38,6 @@ Public Class DAL_SplRateEnt
     Public Function FuncFetchHlvl(ByVal strunqid As String) As String
         Dim dss As DataSet
         Try
-            dss = New DataSet
             With objTxn
                 dss = .FuncSPRtnDS(strunqid, "LON_sSplRateMst_HLvl")
                 FuncFetchHlvl = CStr(dss.Tables(0).Rows(0).Item("splrateid"))
@@ -55,7 +54,6 @@ Public Class DAL_SplRateEnt
         intResult = -1
         ReDim StrLclRet(2)
         DSObj = New DataSet
-        Dim cn As New SqlClient.SqlConnection
         Try
             colParam = New Collection
             colparamName = New Collection
