@@ -90,13 +90,11 @@ Public Class DAL_ReceiptNoModification
     ''' "&lt;a&gt;&lt;b&gt;2&lt;/b&gt;&lt;/a&gt;".
     ''' </summary>
     Public Function SetTagValue(ByVal XMLStr As String, ByVal TagName As String, ByVal value As String) As String
-        Dim XMLStr2 As String
         Dim xmldoc As New XmlDocument
         xmldoc.LoadXml(XMLStr)
-        Dim node As XmlElement = DirectCast(CType(xmldoc.GetElementsByTagName(TagName).Item(0), XmlElement), XmlElement)
+        Dim node As XmlElement = DirectCast(xmldoc.GetElementsByTagName(TagName).Item(0), XmlElement)
         node.InnerXml = value
-        XMLStr2 = xmldoc.InnerXml
-        Return XMLStr2
+        Return xmldoc.InnerXml
     End Function
 
 #End Region
@@ -169,13 +167,11 @@ Public Class DAL_ReceiptNoModification_BRS
     ''' valid markup.
     ''' </summary>
     Public Function SetTagValue(ByVal XMLStr As String, ByVal TagName As String, ByVal value As String) As String
-        Dim XMLStr2 As String
         Dim xmldoc As New XmlDocument
         xmldoc.LoadXml(XMLStr)
-        Dim node As XmlElement = DirectCast(CType(xmldoc.GetElementsByTagName(TagName).Item(0), XmlElement), XmlElement)
+        Dim node As XmlElement = DirectCast(xmldoc.GetElementsByTagName(TagName).Item(0), XmlElement)
         node.InnerXml = value
-        XMLStr2 = xmldoc.InnerXml
-        Return XMLStr2
+        Return xmldoc.InnerXml
     End Function
 
 #End Region
