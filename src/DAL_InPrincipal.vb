@@ -120,9 +120,9 @@ Public Class DAL_InPrincipal
     Public Function GetTagValue(ByVal Str As String, ByVal TagName As String) As String
         Dim xmldoc As New Xml.XmlDocument
         xmldoc.LoadXml(Str)
-        Dim elem As Xml.XmlNodeList = xmldoc.GetElementsByTagName(TagName)
-        If elem.Count > 0 Then
-            Return elem.Item(0).InnerXml
+        Dim nodes As Xml.XmlNodeList = xmldoc.GetElementsByTagName(TagName)
+        If nodes.Count > 0 Then
+            Return nodes.Item(0).InnerXml
         Else
             Return ""
         End If

@@ -71,18 +71,18 @@ Public Class DAL_LON_SQFA
                    objXMLMsg.FuncGetXMLString(strXml, Coln, DS, strerrmsg, "")
                    strXml = objXMLMsg.FuncSetXMLString(Coln, DS, strerrmsg)
 
-                   Dim strBnkBrncode As String
+                   Dim strMnuId As String
                    Dim strUsrId As String
                    Dim evDateTime As String
                    With objBnkSysGen
                        strUsrId = .FnRtnEntColValue(Coln, "evUsrId")
-                       strBnkBrncode = .FnRtnEntColValue(Coln, "evMnuId")
+                       strMnuId = .FnRtnEntColValue(Coln, "evMnuId")
                        evDateTime = .FnRtnEntColValue(Coln, "evDateTime")
                    End With
                    ' Joined with no separator, so "U1", "M2" and "T3" give "U1M2T3".
-                   Dim UserName As String = strUsrId & strBnkBrncode & evDateTime
+                   Dim strUniqueId As String = strUsrId & strMnuId & evDateTime
                    strConn = objBConfg.GetCnStr()
-                   objDATxn.FuncCreateConnection(UserName, strConn)
+                   objDATxn.FuncCreateConnection(strUniqueId, strConn)
                    If flag = "1" Then
                        Oledbcn = New Data.OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filepath & ";Extended Properties=""Excel 8.0;IMEX=2""")
                    Else
