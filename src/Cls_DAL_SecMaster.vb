@@ -9,8 +9,8 @@ Imports WELNONOFRW.FRW
 
 
 ''' <summary>
-''' The security master class shown here holds only connection fields, helper objects and the screen
-''' schema string.
+''' The security master class holds only connection fields, helper objects and the screen schema
+''' string.
 ''' </summary>
 Public Class Cls_DAL_SecMaster
     Private P_CnStr As String

@@ -469,8 +469,8 @@ Public Class DAL_PDCScreen_NEW : Inherits MarshalByRefObject
 End Class
 
 ''' <summary>
-''' VB matches namespace names without regard to case, so this class sits in the same namespace as
-''' WELNONO.DAL_Loans above. Its fields and FnInitComp match DAL_PDCBatch_CCC.
+''' Same fields and FnInitComp as DAL_PDCBatch_CCC. Keep the setup in step with the other classes in
+''' this file.
 ''' </summary>
 Public Class DAL_PREMETCALC : Inherits MarshalByRefObject
 

@@ -9,8 +9,8 @@ Imports WELNONOFRW.FRW
 
 
 ''' <summary>
-''' The security type class shown here holds only connection fields, helper objects and the screen
-''' schema string.
+''' The security type class holds only connection fields, helper objects and the screen schema
+''' string.
 ''' </summary>
 Public Class DAL_SectType
     Private P_CnStr As String
