@@ -58,7 +58,7 @@ Public Class SqlServerStandIn
                 Dim thClient As New Threading.Thread(Sub() SubServe(tcpClient)) With {.IsBackground = True}
                 thClient.Start()
             Loop
-        Catch ex As SocketException
+        Catch ex As Exception When TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException
             ' The listener was stopped.
         End Try
     End Sub
